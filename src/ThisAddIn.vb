@@ -218,7 +218,7 @@ Public NotInheritable Class ThisAddIn
     ''' value, a missing file or a closed window therefore leaves the variable at its default (0 or
     ''' empty) instead of stopping the handler.
     ''' </summary>
-    Private Sub Application_SlideShowBegin(ByVal Wn As SlideShowWindow)
+    Private Sub Application_SlideShowBegin(ByVal Wn As SlideShowWindow) Handles Application.SlideShowBegin
         On Error Resume Next
 
         Dim filename As String
@@ -403,7 +403,7 @@ Public NotInheritable Class ThisAddIn
 
     End Sub
 
-    Private Sub Application_SlideShowEnd(ByVal Pres As Presentation)
+    Private Sub Application_SlideShowEnd(ByVal Pres As Presentation) Handles Application.SlideShowEnd
         On Error Resume Next
         Dim handmode As Integer
         Dim a As Integer
