@@ -17,7 +17,20 @@ Public MustInherit Class AddInTest
     Protected ReadOnly Boxes As New List(Of String)
     Private WithEvents Closer As New Windows.Forms.Timer With {.Interval = 50, .Enabled = True}
 
+    ''' <summary>
+    ''' ppt_exit calls Application.Exit, which sends a quit message to the thread of WinForms' first
+    ''' window: that window is made on a thread of its own, so that no test's thread gets it.
+    ''' </summary>
+    Shared Sub New()
+        Dim first As New Thread(Sub() Call New Control().CreateControl())
+        first.Start()
+        first.Join()
+    End Sub
+
     Protected Sub Start(Optional ByVal Version As String = "16.0")
+        ' Each start is a new PowerPoint process, so the add-in's module state starts empty.
+        checkvalue = Nothing
+        EndEvent = 0
         Host = New PowerPointHost(Path.Combine(Folder, "PPT.dll"), Version)
     End Sub
 
@@ -66,7 +79,7 @@ Public MustInherit Class AddInTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Host IsNot Nothing Then Host.App.Quit()
+        Host?.App.Quit()
         Closer.Dispose()
         File.WriteAllText(DataPath, SavedData)
         Registry.CurrentUser.DeleteSubKeyTree("PPTandtime", False)

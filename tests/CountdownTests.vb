@@ -67,4 +67,80 @@ Public Class CountdownTests
             Host.App.Quit()
         Next
     End Sub
+
+    <Fact>
+    Public Sub At_zero_EndEvent_3_or_2_shows_the_end_box_then_goes_to_lastpage_or_presses_Esc()
+        SetReg("PPTandtime", "second_Record", 1)
+        StartTimedShow("checkvalue", "10000000000000000001", "EndEvent", "3", "lastpage", "12", "tellShowtittle", "计时", "tellShowtext", "到")
+        Boxes.Clear()
+        SetReg("PPTandtime", "time", 1500)
+        Assert.True(WaitFor(Function() Position("A.pptx") = 5, 4))
+        Assert.Equal("计时: 到", Boxes.Single())
+        Assert.True(Form().Timer5.Enabled And Form().Timer6.Enabled)
+        ' EndEvent 2 presses Esc through user32, which is not to be had: the box is as far as it goes.
+        Host.App.Quit()
+        SetReg("PPTandtime", "meeting", 0)
+        StartTimedShow("EndEvent", "2")
+        Boxes.Clear()
+        SetReg("PPTandtime", "time", 1500)
+        Assert.True(WaitFor(Function() Boxes.Count > 0, 4))
+        Assert.Equal("计时: 到", Boxes.Single())
+    End Sub
+
+    <Fact>
+    Public Sub A_page_alert_shows_its_box_and_moves_the_show_one_slide_on()
+        For Each setting In {"pagetitle=翻页", "pageword=下一页", "pagecheck=001", "pageendevent=2"}
+            SetIni("MDBsettings", setting.Split("="c)(0), setting.Split("="c)(1))
+        Next
+        Start()
+        Run("open A.pptx 5", "show A.pptx")
+        Boxes.Clear()
+        SetReg("PPTandtime", "pagetime", "True")
+        Assert.True(WaitFor(Function() Position("A.pptx") = 2))
+        Assert.Equal("翻页: " & Showtext_new("下一页"), Boxes.Single())
+        Assert.Null(Reg("PPTandtime", "pagetime"))
+        Run("goto A.pptx 5")
+        SetIni("pagetime", "pagetime", "True")
+        Assert.True(WaitFor(Function() Position("A.pptx") = 1))
+        Assert.Null(Ini("pagetime", "pagetime"))
+    End Sub
+
+    <Fact>
+    Public Sub Moving_the_show_records_its_page()
+        Start()
+        Run("open A.pptx 5", "show A.pptx", "goto A.pptx 4")
+        Assert.True(WaitFor(Function() Ini("MDBsettings", "currentpage") = "4"))
+        Assert.Equal(4, Reg("Software\MDBsettings", "currentpage"))
+        Assert.Equal({"A.pptx", "5"}, {Ini("MDBsettings", "currentppt"), Ini("MDBsettings", "currentcount")})
+        Assert.Equal({"A.pptx", 5}, {Reg("Software\MDBsettings", "currentppt"), Reg("Software\MDBsettings", "currentcount")})
+    End Sub
+
+    <Fact>
+    Public Sub In_meeting_mode_the_first_show_is_recorded_and_a_second_show_is_timed()
+        SetReg("PPTandtime", "meeting", 1)
+        SetIni("MDBsettings", "checkvalue", "1")
+        Start()
+        Run("open A.pptx 5", "open B.pptx 3", "show A.pptx", "goto A.pptx 3")
+        Assert.Equal("A.pptx", Reg("PPTandtime", "meetname"))
+        Assert.True(WaitFor(Function() Ini("MDBsettings", "currentpage") = "3"))
+        Assert.Equal("", Form().Label2.Text)
+        Run("show B.pptx")
+        Assert.True(WaitFor(Function() Form().Label2.Text <> ""))
+        Run("end B.pptx", "goto A.pptx 4")
+        Assert.True(WaitFor(Function() Ini("MDBsettings", "currentpage") = "4"))
+        Assert.Equal("A.pptx", Ini("MDBsettings", "currentppt"))
+        Assert.Equal(4, Reg("Software\MDBsettings", "currentpage"))
+    End Sub
+
+    <Fact>
+    Public Sub Ending_a_show_with_EndEvent_2_closes_PowerPoint()
+        SetReg("PPTandtime", "meeting", 0)
+        SetReg("PPTandtime", "clockopen", 1)
+        StartTimedShow("checkvalue", "1", "EndEvent", "2")
+        Run("open B.pptx 3", "end A.pptx")
+        Assert.Null(Reg("PPTandtime", "clockopen"))
+        Assert.Equal(0, Host.App.Presentations.Count)
+        Assert.Null(Host.AddIn)
+        Assert.Equal(0, Host.App.CommandBars("Slide Show").Controls.Count)
+    End Sub
 End Class
