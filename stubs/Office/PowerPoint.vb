@@ -9,6 +9,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         ' PowerPoint runs as a single instance: New Application attaches to the one running.
         Private Shared Running As Application
         Private ReadOnly Host As Application
+        Private Closing As Boolean
         Friend Active As Presentation
 
         Public Property Version As String = "16.0"
@@ -66,10 +67,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Sub Quit()
             If Host IsNot Me Then
                 Host.Quit()
-            ElseIf Running Is Me Then
-                For i = Presentations.Count To 1 Step -1
-                    Presentations(i).Close()
-                Next
+            ElseIf Not Closing Then
+                Closing = True
+                Do While Presentations.Count > 0
+                    Presentations(Presentations.Count).Close()
+                Loop
                 Running = Nothing
                 Console.WriteLine("PowerPoint closed")
                 RaiseEvent Closed()
@@ -138,8 +140,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
         ''' <summary>Ends the show, if any, and closes without asking to save.</summary>
         Public Sub Close()
+            If Not App.Presentations.List.Remove(Me) Then Return
             If Show IsNot Nothing Then Show.View.Exit()
-            App.Presentations.List.Remove(Me)
             If App.Active Is Me Then App.Active = App.Presentations.List.LastOrDefault()
             Console.WriteLine(Name & " closed")
         End Sub
