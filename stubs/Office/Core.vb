@@ -8,7 +8,6 @@ Namespace Microsoft.Office.Core
     End Enum
 
     Public Enum MsoTriState
-        msoFalse = 0
         msoTrue = -1
     End Enum
 
