@@ -485,11 +485,11 @@ Module Menu_ppt
         Dim x As Integer
         Dim meetFuction As Integer
 
+        On Error Resume Next
         Err.Clear()
         Dim shellobject
         shellobject = CreateObject("WSCRIPT.SHELL")
-        ' This sub has no On Error handler, so a missing meeting value throws to the caller.
-        ' Err.Clear does not guard the read.
+        ' A missing meeting value leaves meetFuction at 0.
         meetFuction = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
         shellobject = Nothing
 
@@ -529,7 +529,7 @@ Module Menu_ppt
         Dim x As Integer
         Dim meetFuction As Integer
 
-
+        On Error Resume Next
         Err.Clear()
         Dim shellobject
         shellobject = CreateObject("WSCRIPT.SHELL")

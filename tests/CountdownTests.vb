@@ -55,8 +55,9 @@ Public Class CountdownTests
 
     <Fact>
     Public Sub At_zero_EndEvent_1_shows_the_end_box_and_ends_the_shows_but_the_meeting_one()
+        ' A meeting value that the settings program has not written counts as 0.
         For Each meeting In {0, 1}
-            SetReg("PPTandtime", "meeting", meeting)
+            If meeting = 1 Then SetReg("PPTandtime", "meeting", meeting)
             StartTimedShow("checkvalue", "10000000000000000001", "EndEvent", "1", "tellShowtittle", "会议", "tellShowtext", "时间到了", "B.pptx")
             Boxes.Clear()
             SetReg("PPTandtime", "time", 1500)
