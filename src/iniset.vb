@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Reads and writes the INI text file TimeData.db in managed code, as Windows' profile-string
-''' functions do: sections and keys match without regard to case.
+''' functions do: in the system's ANSI code page, with sections and keys matched without regard to
+''' case.
 ''' </summary>
 Module iniset
     ''' <summary>
@@ -9,7 +10,7 @@ Module iniset
     ''' </summary>
     Public Function inifile(ByVal mode As String, ByVal file As String, ByVal section As String, ByVal key As String, ByVal value As String) As String
         Dim lines As New List(Of String)
-        If IO.File.Exists(file) Then lines.AddRange(IO.File.ReadAllLines(file))
+        If IO.File.Exists(file) Then lines.AddRange(IO.File.ReadAllLines(file, Text.Encoding.Default))
         ' The section runs from its header to the next header or the end of the file.
         Dim head As Integer = lines.FindIndex(Function(l) StrComp(l.Trim(), "[" & section & "]", CompareMethod.Text) = 0)
         Dim tail As Integer = lines.Count
@@ -41,7 +42,7 @@ Module iniset
                 If head < 0 Then Return CStr(True)
                 lines.RemoveRange(head, tail - head)
         End Select
-        IO.File.WriteAllLines(file, lines)
+        IO.File.WriteAllLines(file, lines, Text.Encoding.Default)
         Return CStr(True)
     End Function
 End Module
