@@ -284,17 +284,15 @@ Public Class Frm_tixing
     Dim filepath As String = pathget()
     Dim datapath As String = filepath & "TimeData.db"
     Dim pageCount As Integer = pptAppl.ActivePresentation.Slides.Count
-    Dim pageCountnum As Integer = pageCount.ToString
     Dim pagenumber As Integer = pptAppl.ActivePresentation.SlideShowWindow.View.CurrentShowPosition
-    Dim pagenumbernum As Integer = pagenumber.ToString
-    Dim pptname As String = pptAppl.ActivePresentation.Name.ToString
+    Dim pptname As String = pptAppl.ActivePresentation.Name
     Dim wshshell = CreateObject("WSCRIPT.SHELL")
     checkvalue = wshshell.RegRead("HKEY_CURRENT_USER\Software\MDBsettings\checkvalue")
     EndEvent = wshshell.RegRead("HKEY_CURRENT_USER\Software\MDBsettings\EndEvent")
     lastpage = wshshell.RegRead("HKEY_CURRENT_USER\Software\MDBsettings\lastpage")
     wshshell = Nothing
     If EndEvent = 3 And Mid(checkvalue, 1, 1) = "0" Then
-      If lastpage = pagenumbernum Then
+      If lastpage = pagenumber Then
         Me.Label2.Text = ""
         Me.Time_all_int = 150
         Me.cur_time = 150000
@@ -306,10 +304,10 @@ Public Class Frm_tixing
       Me.Timer1.Enabled = False
       Me.Timer2.Enabled = False
     End If
-    If EndEvent = 3 And pageCountnum > 1 And Mid(checkvalue, 1, 1) = "1" Then
+    If EndEvent = 3 And pageCount > 1 And Mid(checkvalue, 1, 1) = "1" Then
       ' A lastpage beyond the end of the show also matches while the show is on its last slide.
       ' For example, lastpage 12 with 10 slides triggers on slide 10.
-      If lastpage = pagenumbernum Or (lastpage > pageCountnum And pagenumbernum = pageCountnum) Then
+      If lastpage = pagenumber Or (lastpage > pageCount And pagenumber = pageCount) Then
         Me.Label2.Text = ""
         Me.Timer1.Enabled = False
         Me.Timer2.Enabled = False
@@ -338,18 +336,18 @@ Public Class Frm_tixing
     End If
     ' The current show, page and count are written only when the page or show name changes, and
     ' only while Timer5 is enabled.
-    If Val(Me.Label3.Text) <> pagenumbernum Or Me.Label6.Text <> pptname Then
+    If Val(Me.Label3.Text) <> pagenumber Or Me.Label6.Text <> pptname Then
       If Me.Timer5.Enabled = False Then Exit Sub
-      Me.Label3.Text = pagenumbernum
+      Me.Label3.Text = pagenumber
       Me.Label6.Text = pptname
       wshshell = CreateObject("WSCRIPT.SHELL")
       wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentppt", pptname, "REG_SZ")
-      wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentpage", pagenumbernum, "REG_DWORD")
-      wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentcount", pageCountnum, "REG_DWORD")
+      wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentpage", pagenumber, "REG_DWORD")
+      wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentcount", pageCount, "REG_DWORD")
       wshshell = Nothing
       Call iniset.inifile("write", datapath, "MDBsettings", "currentppt", pptname)
-      Call iniset.inifile("write", datapath, "MDBsettings", "currentpage", pagenumbernum)
-      Call iniset.inifile("write", datapath, "MDBsettings", "currentcount", pageCountnum)
+      Call iniset.inifile("write", datapath, "MDBsettings", "currentpage", pagenumber)
+      Call iniset.inifile("write", datapath, "MDBsettings", "currentcount", pageCount)
       Me.Timer5.Enabled = True
     End If
   End Sub
@@ -365,21 +363,19 @@ Public Class Frm_tixing
     Dim filepath As String = pathget()
     Dim datapath As String = filepath & "TimeData.db"
     Dim pageCount As Integer = pptAppl.ActivePresentation.Slides.Count
-    Dim pageCountnum As Integer = pageCount.ToString
     Dim pagenumber As Integer = pptAppl.ActivePresentation.SlideShowWindow.View.CurrentShowPosition
-    Dim pagenumbernum As Integer = pagenumber.ToString
-    Dim pptname As String = pptAppl.ActivePresentation.Name.ToString
+    Dim pptname As String = pptAppl.ActivePresentation.Name
     ' Label5 holds the last page written, so an unchanged page causes no writes.
-    If Val(Me.Label5.Text) = pagenumbernum Then Exit Sub
-    Me.Label5.Text = pagenumbernum
+    If Val(Me.Label5.Text) = pagenumber Then Exit Sub
+    Me.Label5.Text = pagenumber
     Dim wshshell = CreateObject("WSCRIPT.SHELL")
     wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentppt", pptname, "REG_SZ")
-    wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentpage", pagenumbernum, "REG_DWORD")
-    wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentcount", pageCountnum, "REG_DWORD")
+    wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentpage", pagenumber, "REG_DWORD")
+    wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\currentcount", pageCount, "REG_DWORD")
     wshshell = Nothing
     Call iniset.inifile("write", datapath, "MDBsettings", "currentppt", pptname)
-    Call iniset.inifile("write", datapath, "MDBsettings", "currentpage", pagenumbernum)
-    Call iniset.inifile("write", datapath, "MDBsettings", "currentcount", pageCountnum)
+    Call iniset.inifile("write", datapath, "MDBsettings", "currentpage", pagenumber)
+    Call iniset.inifile("write", datapath, "MDBsettings", "currentcount", pageCount)
   End Sub
 
   ''' <summary>

@@ -590,8 +590,8 @@ Module Menu_ppt
     Public Sub timer5_process()
         Dim pagecur As Integer
         Dim pagecount As Integer
-        pagecur = pptAppl.ActivePresentation.SlideShowWindow.View.CurrentShowPosition.ToString()
-        pagecount = pptAppl.ActivePresentation.Slides.Count.ToString()
+        pagecur = pptAppl.ActivePresentation.SlideShowWindow.View.CurrentShowPosition
+        pagecount = pptAppl.ActivePresentation.Slides.Count
         ' Advances one slide and wraps to slide 1 from the last one.
         If pagecur < pagecount Then
             pptAppl.ActivePresentation.SlideShowWindow.View.GotoSlide(pagecur + 1, MsoTriState.msoTrue)
