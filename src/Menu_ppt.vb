@@ -483,19 +483,19 @@ Module Menu_ppt
 
     Public Sub timer2_endEvent_one()
         Dim x As Integer
-        Dim meetFuction As Integer
+        Dim meeting As Integer
 
         On Error Resume Next
         Err.Clear()
         Dim shellobject
         shellobject = CreateObject("WSCRIPT.SHELL")
-        ' A missing meeting value leaves meetFuction at 0.
-        meetFuction = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
+        ' A missing value leaves meeting at 0.
+        meeting = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
         shellobject = Nothing
 
         ' A meeting value of 0 ends every show. Otherwise the show whose presentation name equals
         ' meetname keeps running.
-        If meetFuction = 0 Then
+        If meeting = 0 Then
 
             ' Walks backwards because each exited show leaves SlideShowWindows, which would shift
             ' the higher indexes.
@@ -506,15 +506,15 @@ Module Menu_ppt
             Next x
 
         Else
-            Dim meetFuctionName As String
+            Dim meetname As String
             Err.Clear()
             shellobject = CreateObject("WSCRIPT.SHELL")
-            meetFuctionName = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meetname")
+            meetname = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meetname")
             shellobject = Nothing
 
             For x = pptAppl.SlideShowWindows.Count To 1 Step -1
 
-                If pptAppl.SlideShowWindows(x).Presentation.Name <> meetFuctionName Then
+                If pptAppl.SlideShowWindows(x).Presentation.Name <> meetname Then
                     pptAppl.SlideShowWindows(x).View.Exit()
 
                 End If
@@ -527,17 +527,17 @@ Module Menu_ppt
     Public Sub timer2_endEvent_two()
 
         Dim x As Integer
-        Dim meetFuction As Integer
+        Dim meeting As Integer
 
         On Error Resume Next
         Err.Clear()
         Dim shellobject
         shellobject = CreateObject("WSCRIPT.SHELL")
-        meetFuction = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
+        meeting = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
         shellobject = Nothing
 
 
-        If meetFuction = 0 Then
+        If meeting = 0 Then
 
             ' Sends one Esc press and release per show window to whichever window has keyboard
             ' focus, instead of calling Exit as the meeting branch does.
@@ -548,16 +548,16 @@ Module Menu_ppt
                 keybd_event(27, 0, KEYEVENTF_KEYUP, 0)
             Next x
         Else
-            Dim meetFuctionName As String
+            Dim meetname As String
             Err.Clear()
 
             shellobject = CreateObject("WSCRIPT.SHELL")
-            meetFuctionName = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meetname")
+            meetname = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\meetname")
             shellobject = Nothing
 
             For x = pptAppl.SlideShowWindows.Count To 1 Step -1
 
-                If pptAppl.SlideShowWindows(x).Presentation.Name <> meetFuctionName Then
+                If pptAppl.SlideShowWindows(x).Presentation.Name <> meetname Then
                     pptAppl.SlideShowWindows(x).View.Exit()
 
                 End If

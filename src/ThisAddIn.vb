@@ -226,13 +226,13 @@ Public NotInheritable Class ThisAddIn
         Dim pathname As String
         Dim filesize As Integer
         Dim returnvalue1 As Integer
-        Dim handmode As Integer
+        Dim meeting As Integer
         Dim handname As String
         Dim currentpage As Integer
         Dim a As Integer
         Dim currentcount As Integer
 
-        ' The branches below depend on this count of open slide show windows. With handmode 0,
+        ' The branches below depend on this count of open slide show windows. With meeting 0,
         ' only a count of 1 continues. Otherwise only a count of 2 reaches the registration check
         ' and the timer setup.
         a = pptAppl.SlideShowWindows.Count
@@ -284,9 +284,9 @@ Public NotInheritable Class ThisAddIn
 
             '创建WscriptShell实例
             pptWSH = CreateObject("WSCRIPT.SHELL")
-            ' RegRead raises an error when the value is absent, so handmode then stays 0 and the
+            ' RegRead raises an error when the value is absent, so meeting then stays 0 and the
             ' single-show path is taken.
-            handmode = pptWSH.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
+            meeting = pptWSH.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
             ' Only the first character of checkvalue is tested, here and again when the show ends.
             checkvalue = pptWSH.RegRead("HKEY_CURRENT_USER\PPTandtime\checkvalue")
             pptWSH = Nothing
@@ -308,7 +308,7 @@ Public NotInheritable Class ThisAddIn
             pptWSH.RegWrite("HKEY_CURRENT_USER\PPTandtime\exitpptpd", 1, "REG_DWORD")
             pptWSH.RegWrite("HKEY_CURRENT_USER\PPTandtime\exitpagepd", 1, "REG_DWORD")
             pptWSH = Nothing
-            If handmode = 0 Then
+            If meeting = 0 Then
 
                 If a > 1 Then
                     Exit Sub
@@ -405,21 +405,21 @@ Public NotInheritable Class ThisAddIn
 
     Private Sub Application_SlideShowEnd(ByVal Pres As Presentation) Handles Application.SlideShowEnd
         On Error Resume Next
-        Dim handmode As Integer
+        Dim meeting As Integer
         Dim a As Integer
         ' The same count rules as at show start decide whether the timers are stopped. With
-        ' handmode 0 and more than one window, or otherwise more than two, nothing below runs.
+        ' meeting 0 and more than one window, or otherwise more than two, nothing below runs.
         a = pptAppl.SlideShowWindows.Count
         '创建WscriptShell实例
         Dim pptWSH
 
         pptWSH = CreateObject("WSCRIPT.SHELL")
-        handmode = pptWSH.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
+        meeting = pptWSH.RegRead("HKEY_CURRENT_USER\PPTandtime\meeting")
         ' handname is overwritten with "1" rather than deleted, so a reader of this value sees "1"
         ' after any show ends.
         pptWSH.RegWrite("HKEY_CURRENT_USER\PPTandtime\handname", 1, "REG_SZ")
         pptWSH = Nothing
-        If handmode = 0 Then
+        If meeting = 0 Then
 
             If a > 1 Then
 
@@ -474,8 +474,8 @@ Public NotInheritable Class ThisAddIn
         pptWSH = Nothing
 
         ' ppt_exit runs only after the registry cleanup above, and only when EndEvent is 2,
-        ' checkvalue starts with "1" and handmode is 0.
-        If EndEvent = 2 And Mid(checkvalue, 1, 1) = "1" And handmode = 0 Then
+        ' checkvalue starts with "1" and meeting is 0.
+        If EndEvent = 2 And Mid(checkvalue, 1, 1) = "1" And meeting = 0 Then
             ppt_exit()
             Exit Sub
   
