@@ -49,7 +49,7 @@ Public Class Frm_tixing
         Me.Timer6.Enabled = True
         Me.Label4.Text = "0"
       Else
-        Dim showEnable As Boolean = iniset.inifile("write", datapath, "timer", "timershow", False)
+        Call iniset.inifile("write", datapath, "timer", "timershow", False)
         Err.Clear()
         Dim wshshell = CreateObject("WSCRIPT.SHELL")
         wshshell.RegWrite("HKEY_CURRENT_USER\PPTandtime\timershow", False, "REG_SZ")
@@ -84,20 +84,20 @@ Public Class Frm_tixing
     Dim wshshell = CreateObject("WSCRIPT.SHELL")
     ' A time value in the registry or the file replaces the running count. Both entries are
     ' deleted after reading, so each one is used only once.
-    Dim time_num_int_two As Long = wshshell.RegRead("HKEY_CURRENT_USER\PPTandtime\time")
+    Dim new_time As Long = wshshell.RegRead("HKEY_CURRENT_USER\PPTandtime\time")
     wshshell.RegDelete("HKEY_CURRENT_USER\PPTandtime\time")
     Time_three = wshshell.RegRead("HKEY_CURRENT_USER\Software\MDBsettings\Time_three")
     wshshell = Nothing
     ' A missing key leaves the value at 0, because the failed read is skipped, and the file is
     ' then tried.
-    If time_num_int_two < 500 Then
+    If new_time < 500 Then
       Err.Clear()
-      time_num_int_two = Val(Trim(iniset.inifile("readpart", datapath, "time", "time", "0")))
+      new_time = Val(Trim(iniset.inifile("readpart", datapath, "time", "time", "0")))
       Call iniset.inifile("delall", datapath, "time", "", "")
     End If
     ' Only values above 1000 ms replace cur_time. Smaller or zero values leave the count running
     ' as it was.
-    If time_num_int_two > 1000 Then Me.cur_time = time_num_int_two
+    If new_time > 1000 Then Me.cur_time = new_time
     Call getnewtime()
   End Sub
 
@@ -129,7 +129,6 @@ Public Class Frm_tixing
       Me.Timer6.Enabled = False
       Me.Time_all_int = 150
       Me.cur_time = 150000
-      Me.Label2.Text = ""
       Exit Sub
     End If
     ' This compares whole seconds, so 1499 ms counts as 1. Case Time_three is tested first, so it
@@ -206,7 +205,6 @@ Public Class Frm_tixing
             Me.cur_time = 1500000
             Exit Sub
         End Select
-        Dim datapath As String = filepath & "TimeData.db"
         ' The stored time is cleared here so that Label_change cannot pick up a stale value as an
         ' override next time.
         Call iniset.inifile("delall", filepath & "TimeData.db", "time", "", "")
@@ -315,7 +313,6 @@ Public Class Frm_tixing
         Me.Timer6.Enabled = False
         Me.Time_all_int = 150
         Me.cur_time = 15000
-        Me.Label2.Text = ""
         Me.Label4.Text = "0"
         wshshell = CreateObject("WSCRIPT.SHELL")
         wshshell.RegWrite("HKEY_CURRENT_USER\Software\MDBsettings\secondclockstart", "True", "REG_SZ")
