@@ -51,13 +51,13 @@ Module Menu_ppt
     Public Function IsFileRun(ByVal pFile As String) As Boolean
         '''获取文件Handle
         '''判断文件是否被使用
-        Dim m_Index As Integer
+        Dim desiredAccess As Integer
         Dim lngReturnValue As Long
 
-        m_Index = GENERIC_READ Or GENERIC_WRITE
+        desiredAccess = GENERIC_READ Or GENERIC_WRITE
         '设置文件为可读写
         lngReturnValue = CreateFile(pFile, _
-         m_Index, _
+         desiredAccess, _
          0, _
          vbNullString, _
          OPEN_EXISTING, _
@@ -94,7 +94,6 @@ Module Menu_ppt
 
         End If
         If bRun Then
-            datapath = pptrunpath & "TimeData.db"
             bRun = inifile("write", datapath, "timer", "timershow", True)
             Dim shellobject
 
@@ -143,7 +142,7 @@ Module Menu_ppt
     End Sub
 
     Public Sub addright_menu()
-        Dim j, objCount As Integer, clocklen As Integer
+        Dim j As Integer, clocklen As Integer
         On Error Resume Next
         delright_menu()
         ' Each call deletes at most one matching button per bar, so two calls also clear a
@@ -153,13 +152,12 @@ Module Menu_ppt
         Dim retValue As Integer
         Dim Ret As String
         For j = 1 To 95
-            Dim mm As String
-            mm = pptAppl.CommandBars(j).Name.ToString
-            Select Case mm
+            Dim barName As String
+            barName = pptAppl.CommandBars(j).Name
+            Select Case barName
               Case "Slide Show"
-                objCount = j
                 ' Before:=1 puts the button first in the menu.
-                NewButton = pptAppl.CommandBars(objCount).Controls.Add(MsoControlType.msoControlButton, , , 1)
+                NewButton = pptAppl.CommandBars(j).Controls.Add(MsoControlType.msoControlButton, , , 1)
 
                 With NewButton
                     .Caption = "显示计时时钟"
@@ -324,9 +322,9 @@ Module Menu_ppt
             ' key. A failure there is not caught and reaches the caller.
             pathget1 = shellobject.RegRead("HKEY_CURRENT_USER\PPTandtime\pathget")
         Catch ex As Exception
-            Dim checkremo As String = "HKEY_CURRENT_USER\Software\Microsoft\Office\PowerPoint\Addins\PPTTimer64\Manifest"
+            Dim manifestKey As String = "HKEY_CURRENT_USER\Software\Microsoft\Office\PowerPoint\Addins\PPTTimer64\Manifest"
 
-            pathget1 = shellobject.RegRead(checkremo)
+            pathget1 = shellobject.RegRead(manifestKey)
             ' Drops the first 8 and last 16 characters of the manifest value, so a 40-character
             ' value keeps characters 9 to 24. The value must be at least 24 characters long, or
             ' Mid gets a negative length and throws.

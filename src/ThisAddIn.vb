@@ -267,7 +267,7 @@ Public NotInheritable Class ThisAddIn
             ' Only a file whose length matches getfilesize("left") is started.
             If filesize = getfilesize("left") Then
 
-                returnvalue1 = ShellExecute(0&, "Open", pathname & "pptclock.exe", "", "", 1)
+                returnvalue1 = ShellExecute(0, "Open", pathname & "pptclock.exe", "", "", SW_SHOWNORMAL)
 
                 ' ShellExecute returns 32 or less on failure, so Shell is tried as a second way to
                 ' start the same program, without taking focus.
