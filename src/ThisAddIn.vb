@@ -229,13 +229,13 @@ Public NotInheritable Class ThisAddIn
         Dim meeting As Integer
         Dim handname As String
         Dim currentpage As Integer
-        Dim a As Integer
+        Dim showcount As Integer
         Dim currentcount As Integer
 
         ' The branches below depend on this count of open slide show windows. With meeting 0,
         ' only a count of 1 continues. Otherwise only a count of 2 reaches the registration check
         ' and the timer setup.
-        a = pptAppl.SlideShowWindows.Count
+        showcount = pptAppl.SlideShowWindows.Count
 
         '获取page
         currentcount = pptAppl.ActivePresentation.Slides.Count
@@ -310,12 +310,12 @@ Public NotInheritable Class ThisAddIn
             pptWSH = Nothing
             If meeting = 0 Then
 
-                If a > 1 Then
+                If showcount > 1 Then
                     Exit Sub
                 End If
             Else
 
-                If a = 1 Then
+                If showcount = 1 Then
 
                     pptWSH = CreateObject("WSCRIPT.SHELL")
                     pptWSH.RegWrite("HKEY_CURRENT_USER\PPTandtime\meetname", pptAppl.ActivePresentation.Name, "REG_SZ")
@@ -329,7 +329,7 @@ Public NotInheritable Class ThisAddIn
                     myform1.Timer7.Enabled = False
                 End If
 
-                If Not a = 2 Then
+                If Not showcount = 2 Then
 
                     Exit Sub
 
@@ -406,10 +406,10 @@ Public NotInheritable Class ThisAddIn
     Private Sub Application_SlideShowEnd(ByVal Pres As Presentation) Handles Application.SlideShowEnd
         On Error Resume Next
         Dim meeting As Integer
-        Dim a As Integer
+        Dim showcount As Integer
         ' The same count rules as at show start decide whether the timers are stopped. With
         ' meeting 0 and more than one window, or otherwise more than two, nothing below runs.
-        a = pptAppl.SlideShowWindows.Count
+        showcount = pptAppl.SlideShowWindows.Count
         '创建WscriptShell实例
         Dim pptWSH
 
@@ -421,7 +421,7 @@ Public NotInheritable Class ThisAddIn
         pptWSH = Nothing
         If meeting = 0 Then
 
-            If a > 1 Then
+            If showcount > 1 Then
 
                 Exit Sub
 
@@ -429,11 +429,11 @@ Public NotInheritable Class ThisAddIn
 
         Else
 
-            If a > 2 Then
+            If showcount > 2 Then
 
                 Exit Sub
 
-            ElseIf a = 2 Then
+            ElseIf showcount = 2 Then
                 myform1.Label5.Text = 0
                 myform1.Timer6.Enabled = False
                 myform1.Timer7.Enabled = True
@@ -458,7 +458,7 @@ Public NotInheritable Class ThisAddIn
         pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\exitpptpd")
         ' exitpagepd and meetname are removed only when the last counted show ends, so that they
         ' stay set while another show is still open.
-        If a = 1 Then
+        If showcount = 1 Then
 
             pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\exitpagepd")
         End If
@@ -467,7 +467,7 @@ Public NotInheritable Class ThisAddIn
         pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\timershow")
         pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\timerpause")
         pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\time")
-        If a = 1 Then
+        If showcount = 1 Then
             pptWSH.RegDelete("HKEY_CURRENT_USER\PPTandtime\meetname")
 
         End If
